@@ -1,0 +1,16 @@
+Imports Xunit
+
+Public Class PruebasConfiguracion
+
+    <Fact>
+    Public Sub ReperarDatosConfi_lee_la_configuracion_de_cada_clave()
+        Preparar()
+        ReperarDatosConfi("CARTA")
+        Assert.Equal("C:\SYSTEMDOC\PROCESADOS\", prutaDestino)
+        Assert.Equal("clientes", dtabla)
+        ReperarDatosConfi("AVISO")
+        Assert.Equal("", prutaDestino)
+        Assert.Equal("avisos", dtabla)
+    End Sub
+
+End Class
