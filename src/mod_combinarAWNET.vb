@@ -37,7 +37,7 @@ Public Module mod_combinarAWNET
         'VERIFICAR QUE EXISTA REGISTRO DE CONFIGURACON CLAVE - PLANTILLA
         If hayDatos = False Then
             'si no existe plantilla para la clave, no hay documento que combinar
-            MsgBox("NO existe plantilla de la clave: " & pplantilla, vbOKOnly, "Importante")
+            MsgBox("NO existe plantilla de la clave: " & ClaveDoc, vbOKOnly, "Importante")
             Exit Sub
         End If
 

@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports System.Windows.Forms
 Imports Xunit
 
 ' Las pruebas comparten el estado de los modulos de la biblioteca: corren una tras otra.
@@ -16,6 +18,13 @@ INSERT INTO documento VALUES (2, 'Aviso', 'avisos', NULL, NULL, NULL, NULL, NULL
 INSERT INTO plantilla VALUES ('CARTA', 'C:\SYSTEMDOC\PLANTILLAS\', 'carta.doc', 'C:\SYSTEMDOC\PROCESADOS\', 1);
 INSERT INTO plantilla VALUES ('AVISO', 'C:\SYSTEMDOC\PLANTILLAS\', 'falta.doc', NULL, 2);"
 
+    ' La base de datos a combinar que nombra config.ini.
+    Const datos As String = "
+CREATE TABLE clientes (nombre TEXT, ciudad TEXT);
+INSERT INTO clientes VALUES ('Juan', 'Leon'), ('Ana', 'Puebla');
+CREATE TABLE pedidos (articulo TEXT, cantidad INTEGER, orden INTEGER);
+INSERT INTO pedidos VALUES ('Tuercas', 30, 3), ('Clavos', 10, 1), ('Arandelas', 40, 4), ('Tornillos', 20, 2);"
+
     Private preparado As Boolean
 
     Sub Preparar()
@@ -23,6 +32,8 @@ INSERT INTO plantilla VALUES ('AVISO', 'C:\SYSTEMDOC\PLANTILLAS\', 'falta.doc', 
         IO.File.Copy("config.ini", "C:\SYSTEMDOC\LAYOUT02\config.ini", True)
         IO.File.Delete("C:\SYSTEMDOC\LAYOUT02\LAYOUT02.mdb")
         EjecutarSql("C:\SYSTEMDOC\LAYOUT02\LAYOUT02.mdb", IO.File.ReadAllText("LAYOUT02.sql") & configuracion)
+        IO.File.Delete("C:\SYSTEMDOC\LAYOUT02\bdatos.mdb")
+        EjecutarSql("C:\SYSTEMDOC\LAYOUT02\bdatos.mdb", datos)
         preparado = True
     End Sub
 
@@ -36,5 +47,26 @@ INSERT INTO plantilla VALUES ('AVISO', 'C:\SYSTEMDOC\PLANTILLAS\', 'falta.doc', 
             Assert.Equal(0, proceso.ExitCode)
         End Using
     End Sub
+
+    ' Corre la accion cerrando cada cuadro de mensaje que abra; devuelve sus textos. Un Timer de
+    ' Windows Forms marcha dentro del ciclo modal del cuadro; Mono guarda el texto en msgbox_text.
+    Function Mensajes(accion As Action) As List(Of String)
+        Dim textos As New List(Of String)
+        Using reloj As New Timer With {.Interval = 100}
+            AddHandler reloj.Tick,
+                Sub()
+                    For Each forma As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                        Dim campo As FieldInfo = forma.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        If campo IsNot Nothing Then
+                            textos.Add(CStr(campo.GetValue(forma)))
+                            forma.Close()
+                        End If
+                    Next
+                End Sub
+            reloj.Start()
+            accion()
+        End Using
+        Return textos
+    End Function
 
 End Module

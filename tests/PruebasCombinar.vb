@@ -1,0 +1,36 @@
+Imports Xunit
+
+Public Class PruebasCombinar
+
+    Const plantilla As String = "C:\SYSTEMDOC\PLANTILLAS\carta.doc"
+
+    Sub New()
+        Preparar()
+        IO.File.WriteAllLines(plantilla, {"CARTA DE PEDIDO", "Estimado «nombre» de «ciudad»:", "|Articulo|Cantidad|", "|||", "|||"})
+    End Sub
+
+    <Fact>
+    Public Sub PrepararLaCombinar_combina_guarda_y_llena_el_detalle()
+        Dim salida As String = "C:\SYSTEMDOC\PROCESADOS\Juan.doc"
+        IO.File.Delete(salida)
+        Assert.Empty(Mensajes(Sub() PrepararLaCombinar("CARTA")))
+        Assert.Equal({"CARTA DE PEDIDO", "Estimado Juan de Leon:", "|Articulo|Cantidad|",
+                      "|Clavos|10|", "|Tornillos|20|", "|Tuercas|30|", "|Arandelas|40|", ChrW(12),
+                      "CARTA DE PEDIDO", "Estimado Ana de Puebla:", "|Articulo|Cantidad|", "|||", "|||"},
+                     IO.File.ReadAllLines(salida))
+    End Sub
+
+    <Fact>
+    Public Sub Errores_se_muestran_en_mensajes()
+        Assert.Equal({"NO existe plantilla de la clave: NOEXISTE"}, Mensajes(Sub() PrepararLaCombinar("NOEXISTE")))
+
+        Dim textos As List(Of String) = Mensajes(Sub() PrepararLaCombinar("AVISO"))
+        Assert.StartsWith("No se encontró plantilla", Assert.Single(textos))
+
+        Dim sinTabla As String = "sintabla.doc"
+        IO.File.WriteAllLines(sinTabla, {"Sin tabla"})
+        ReperarDatosConfi("CARTA")
+        Assert.Equal({"No se pudo localizar ninguna tabla en el documento generado."}, Mensajes(Sub() cargarTabla(sinTabla)))
+    End Sub
+
+End Class
