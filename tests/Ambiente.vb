@@ -15,8 +15,8 @@ Module Ambiente
     Const configuracion As String = "
 INSERT INTO documento VALUES (1, 'Carta', 'clientes', 'pedidos', 'articulo, cantidad', 2, 'orden', 'nombre');
 INSERT INTO documento VALUES (2, 'Aviso', 'avisos', NULL, NULL, NULL, NULL, NULL);
-INSERT INTO plantilla VALUES ('CARTA', 'C:\SYSTEMDOC\PLANTILLAS\', 'carta.doc', 'C:\SYSTEMDOC\PROCESADOS\', 1);
-INSERT INTO plantilla VALUES ('AVISO', 'C:\SYSTEMDOC\PLANTILLAS\', 'falta.doc', NULL, 2);"
+INSERT INTO plantilla VALUES ('CARTA', 'plantillas/', 'carta.doc', 'procesados/', 1);
+INSERT INTO plantilla VALUES ('AVISO', 'plantillas/', 'falta.doc', NULL, 2);"
 
     ' La base de datos a combinar que nombra config.ini.
     Const datos As String = "
@@ -29,6 +29,8 @@ INSERT INTO pedidos VALUES ('Tuercas', 30, 3), ('Clavos', 10, 1), ('Arandelas', 
 
     Sub Preparar()
         If preparado Then Return
+        IO.Directory.CreateDirectory("plantillas")
+        IO.Directory.CreateDirectory("procesados")
         IO.File.Copy("config.ini", "C:\SYSTEMDOC\LAYOUT02\config.ini", True)
         IO.File.Delete("C:\SYSTEMDOC\LAYOUT02\LAYOUT02.mdb")
         EjecutarSql("C:\SYSTEMDOC\LAYOUT02\LAYOUT02.mdb", IO.File.ReadAllText("LAYOUT02.sql") & configuracion)

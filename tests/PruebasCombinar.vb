@@ -2,7 +2,7 @@ Imports Xunit
 
 Public Class PruebasCombinar
 
-    Const plantilla As String = "C:\SYSTEMDOC\PLANTILLAS\carta.doc"
+    Const plantilla As String = "plantillas/carta.doc"
 
     Sub New()
         Preparar()
@@ -11,7 +11,7 @@ Public Class PruebasCombinar
 
     <Fact>
     Public Sub PrepararLaCombinar_combina_guarda_y_llena_el_detalle()
-        Dim salida As String = "C:\SYSTEMDOC\PROCESADOS\Juan.doc"
+        Dim salida As String = "procesados/Juan.doc"
         IO.File.Delete(salida)
         Assert.Empty(Mensajes(Sub() PrepararLaCombinar("CARTA")))
         Assert.Equal({"CARTA DE PEDIDO", "Estimado Juan de Leon:", "|Articulo|Cantidad|",

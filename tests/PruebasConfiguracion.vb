@@ -6,7 +6,7 @@ Public Class PruebasConfiguracion
     Public Sub ReperarDatosConfi_lee_la_configuracion_de_cada_clave()
         Preparar()
         ReperarDatosConfi("CARTA")
-        Assert.Equal("C:\SYSTEMDOC\PROCESADOS\", prutaDestino)
+        Assert.Equal("procesados/", prutaDestino)
         Assert.Equal("clientes", dtabla)
         ReperarDatosConfi("AVISO")
         Assert.Equal("", prutaDestino)
