@@ -15,8 +15,10 @@ Module Ambiente
     Const configuracion As String = "
 INSERT INTO documento VALUES (1, 'Carta', 'clientes', 'pedidos', 'articulo, cantidad', 2, 'orden', 'nombre');
 INSERT INTO documento VALUES (2, 'Aviso', 'avisos', NULL, NULL, NULL, NULL, NULL);
+INSERT INTO documento VALUES (3, 'Lista', 'clientes', 'pedidos', 'articulo', NULL, NULL, NULL);
 INSERT INTO plantilla VALUES ('CARTA', 'plantillas/', 'carta.doc', 'procesados/', 1);
-INSERT INTO plantilla VALUES ('AVISO', 'plantillas/', 'falta.doc', NULL, 2);"
+INSERT INTO plantilla VALUES ('AVISO', 'plantillas/', 'falta.doc', NULL, 2);
+INSERT INTO plantilla VALUES ('LISTA', 'plantillas/', 'lista.doc', 'procesados/', 3);"
 
     ' La base de datos a combinar que nombra config.ini.
     Const datos As String = "

@@ -20,12 +20,31 @@ Public Class PruebasCombinar
                      IO.File.ReadAllLines(salida))
     End Sub
 
+    ' Sin campo de nombre el archivo es ".doc"; sin tabla de tantas columnas como campos se usa la
+    ' primera; sin linea se empieza en la fila 1; sin orden, en el orden de la tabla.
+    <Fact>
+    Public Sub PrepararLaCombinar_sin_nombre_linea_ni_orden()
+        IO.File.WriteAllLines("plantillas/lista.doc", {"|Articulo|Nota|"})
+        IO.File.Delete("procesados/.doc")
+        Assert.Empty(Mensajes(Sub() PrepararLaCombinar("LISTA")))
+        Assert.Equal({"|Tuercas|Nota|", "|Clavos||", "|Arandelas||", "|Tornillos||", ChrW(12), "|Articulo|Nota|"},
+                     IO.File.ReadAllLines("procesados/.doc"))
+    End Sub
+
     <Fact>
     Public Sub Errores_se_muestran_en_mensajes()
         Assert.Equal({"NO existe plantilla de la clave: NOEXISTE"}, Mensajes(Sub() PrepararLaCombinar("NOEXISTE")))
 
         Dim textos As List(Of String) = Mensajes(Sub() PrepararLaCombinar("AVISO"))
         Assert.StartsWith("No se encontró plantilla", Assert.Single(textos))
+
+        ' Sin LAYOUT02.mdb la consulta falla y la clave queda sin plantilla.
+        Dim layout As String = "C:\SYSTEMDOC\LAYOUT02\LAYOUT02.mdb"
+        IO.File.Move(layout, "layout.bak")
+        textos = Mensajes(Sub() PrepararLaCombinar("CARTA"))
+        IO.File.Move("layout.bak", layout)
+        Assert.StartsWith("Error al buscar la plantilla", textos(0))
+        Assert.Equal("NO existe plantilla de la clave: CARTA", textos(1))
 
         Dim sinTabla As String = "sintabla.doc"
         IO.File.WriteAllLines(sinTabla, {"Sin tabla"})
