@@ -12,13 +12,12 @@ Class class_Abrir_ini
         Dim seccionActual As String = ""
         For Each linea As String In IO.File.ReadAllLines(ruta)
             Dim texto As String = linea.Trim()
+            Dim igual As Integer = texto.IndexOf("="c)
             If texto.StartsWith("[") AndAlso texto.EndsWith("]") Then
                 seccionActual = texto.Substring(1, texto.Length - 2).Trim()
-            ElseIf String.Equals(seccionActual, seccion, StringComparison.OrdinalIgnoreCase) AndAlso texto.Contains("=") Then
-                Dim igual As Integer = texto.IndexOf("="c)
-                If String.Equals(texto.Substring(0, igual).Trim(), clave, StringComparison.OrdinalIgnoreCase) Then
-                    Return texto.Substring(igual + 1).Trim()
-                End If
+            ElseIf igual >= 0 AndAlso String.Equals(seccionActual, seccion, StringComparison.OrdinalIgnoreCase) AndAlso
+                   String.Equals(texto.Substring(0, igual).Trim(), clave, StringComparison.OrdinalIgnoreCase) Then
+                Return texto.Substring(igual + 1).Trim()
             End If
         Next
         Return ""
