@@ -47,7 +47,7 @@ Public Module mod_combinarAWNET
         Dim rutaWordDestino As String = prutaDestino & RecuperarNombreArchivo() & ".doc"
         Dim Bdatos As String = dtabla
         Dim consultaSQL As String = "SELECT * FROM [" & Bdatos & "]"
-        Dim ext As String = IO.Path.GetExtension(rutaWordOrigen).ToLower()
+        Dim ext As String = IO.Path.GetExtension(rutaWordDestino).ToLower()
 
         '' Declaramos objetos de Word
         Dim objetoWord As Object = Nothing
@@ -113,8 +113,8 @@ Public Module mod_combinarAWNET
 
             '--6) guardar documento
             Dim formatoSalida As Integer
-            ' 0 is wdFormatDocument and 12 is wdFormatXMLDocument. The ToLower at the extension
-            ' check lets ".DOC" also pick the binary format.
+            ' 0 is wdFormatDocument and 12 is wdFormatXMLDocument. The format follows the extension
+            ' of the output file, so its content matches its name.
             formatoSalida = If(ext = ".doc", 0, 12)
             docActivo.SaveAs2(FileName:=rutaWordDestino, FileFormat:=formatoSalida)
 
@@ -145,6 +145,17 @@ Public Module mod_combinarAWNET
             MessageBox.Show("Error COM de Word" & vbCrLf & comEx.Message & vbCrLf & "0x" & Hex(comEx.ErrorCode))
         Catch ex As Exception
             MessageBox.Show("Mensaje: " & ex.Message & vbCrLf & "HRESULT: 0x" & Hex(ex.HResult) & vbCrLf & "Tipo: " & ex.GetType().FullName)
+        Finally
+            ' Tras un error Word sigue abierto: se cierra sin guardar (0) y se liberan sus referencias.
+            If objetoWord IsNot Nothing Then
+                Try
+                    objetoWord.Quit(0)
+                Catch
+                End Try
+                If docActivo IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(docActivo)
+                If objetoDocumento IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objetoDocumento)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(objetoWord)
+            End If
         End Try
 
     End Sub
@@ -193,8 +204,11 @@ Public Module mod_combinarAWNET
                 hayDatos = True
 
             End If
+            lector.Close()
         Catch ex As Exception
             MessageBox.Show("Error al buscar la plantilla: " & ex.Message)
+        Finally
+            conexion.Close()
         End Try
     End Sub
 
@@ -239,6 +253,7 @@ Public Module mod_combinarAWNET
                     docWord = appWord.Documents.Open(rutaWord)
                 Catch ex As Exception
                     MsgBox("No se pudo iniciar Microsoft Word o abrir el archivo: " & ex.Message, MsgBoxStyle.Critical)
+                    If appWord IsNot Nothing Then appWord.Quit(0)
                     ' Exit Sub still runs Finally and disposes the connection through Using.
                     reader.Close()
                     Exit Sub
@@ -315,6 +330,11 @@ Public Module mod_combinarAWNET
 
             Catch ex As Exception
                 MsgBox("Error al leer la base de datos Access o escribir en Word: " & ex.Message, MsgBoxStyle.Critical)
+                ' Word sigue abierto tras el error: se cierra sin guardar (0).
+                Try
+                    If appWord IsNot Nothing Then appWord.Quit(0)
+                Catch
+                End Try
                 Exit Sub
             Finally
                 If docWord IsNot Nothing Then
@@ -341,7 +361,7 @@ Public Module mod_combinarAWNET
         '---1.- recupero datos para abrir el directorio PROCESADOS
         If Not String.IsNullOrEmpty(idDoc) Then 'id de pdocumento
             ReperarDatosConfi(idDoc)
-            If Not String.IsNullOrEmpty(prutaDestino) Then
+            If hayDatos AndAlso Not String.IsNullOrEmpty(prutaDestino) Then
                 Process.Start("explorer.exe", prutaDestino)
             Else
                 MsgBox("NO se a declaro el directorio de documentos", vbOKOnly, "Importante")

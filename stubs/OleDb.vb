@@ -11,6 +11,8 @@ Namespace Global.System.Data.OleDb
         Implements IDisposable
 
         Friend ReadOnly conexionSqlite As SqliteConnection
+        ' SQLite deja abierto el archivo mientras viva una sentencia preparada; OLE DB lo suelta al cerrar.
+        Friend ReadOnly comandos As New List(Of SqliteCommand)
 
         Public Sub New(cadena As String)
             Dim partes As New Common.DbConnectionStringBuilder With {.ConnectionString = cadena}
@@ -30,10 +32,12 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Sub Close()
+            comandos.ForEach(Sub(comando) comando.Dispose())
             conexionSqlite.Close()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
             conexionSqlite.Dispose()
         End Sub
     End Class
@@ -43,6 +47,7 @@ Namespace Global.System.Data.OleDb
 
         Public Sub New(sql As String, conexion As OleDbConnection)
             comando = New SqliteCommand(sql, conexion.conexionSqlite)
+            conexion.comandos.Add(comando)
             Parameters = New OleDbParameterCollection(comando)
         End Sub
 

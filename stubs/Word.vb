@@ -12,6 +12,13 @@ Namespace Word
 
     <ProgId("Word.Application")>
     Class Aplicacion
+        ' Instancias creadas y aun sin Quit: los procesos de Word que seguirian corriendo.
+        Friend Shared abiertas As Integer
+
+        Public Sub New()
+            abiertas += 1
+        End Sub
+
         Public Property Visible As Boolean
         Public Property DisplayAlerts As Integer
         Public Property ActiveDocument As Documento
@@ -22,8 +29,9 @@ Namespace Word
             End Get
         End Property
 
-        ' Sin proceso de Word no hay nada que cerrar.
+        ' Sin proceso de Word no hay nada que cerrar; solo se lleva la cuenta.
         Public Sub Quit(Optional SaveChanges As Object = Nothing)
+            abiertas -= 1
         End Sub
     End Class
 

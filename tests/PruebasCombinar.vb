@@ -38,6 +38,17 @@ Public Class PruebasCombinar
         Dim textos As List(Of String) = Mensajes(Sub() PrepararLaCombinar("AVISO"))
         Assert.StartsWith("No se encontró plantilla", Assert.Single(textos))
 
+        ' Un campo de combinacion que la tabla no tiene hace fallar la combinacion; una fila de
+        ' celdas unidas hace fallar el llenado del detalle. Word se cierra igual.
+        IO.File.WriteAllLines(plantilla, {"Estimado «apellido»"})
+        Assert.StartsWith("Mensaje: ", Assert.Single(Mensajes(Sub() PrepararLaCombinar("CARTA"))))
+        Assert.Equal(0, Word.Aplicacion.abiertas)
+        IO.File.WriteAllLines("unidas.doc", {"|Articulo|Cantidad|", "|celdas unidas|"})
+        ReperarDatosConfi("CARTA")
+        Assert.StartsWith("Error al leer la base de datos Access", Assert.Single(Mensajes(Sub() cargarTabla("unidas.doc"))))
+        Assert.StartsWith("No se pudo iniciar Microsoft Word", Assert.Single(Mensajes(Sub() cargarTabla("noexiste.doc"))))
+        Assert.Equal(0, Word.Aplicacion.abiertas)
+
         ' Sin LAYOUT02.mdb la consulta falla y la clave queda sin plantilla.
         Dim layout As String = "C:\SYSTEMDOC\LAYOUT02\LAYOUT02.mdb"
         IO.File.Move(layout, "layout.bak")
