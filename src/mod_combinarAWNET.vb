@@ -229,8 +229,6 @@ Public Module mod_combinarAWNET
             consulta &= ";"
         End If
 
-        Dim rutaDatos As String = Mod_variables.rutaOrigenDatos
-        ' BD de datos a extraer info.
         Dim appWord As Object = Nothing
         Dim docWord As Object = Nothing
 
