@@ -45,8 +45,7 @@ Public Module mod_combinarAWNET
         ' The parts are joined as-is, so prutaDestino needs a trailing separator. "C:\Proc\" plus
         ' "Juan" gives "C:\Proc\Juan.doc". An empty name gives "C:\Proc\.doc".
         Dim rutaWordDestino As String = prutaDestino & RecuperarNombreArchivo() & ".doc"
-        Dim Bdatos As String = dtabla
-        Dim consultaSQL As String = "SELECT * FROM [" & Bdatos & "]"
+        Dim consultaSQL As String = "SELECT * FROM [" & dtabla & "]"
         Dim ext As String = IO.Path.GetExtension(rutaWordDestino).ToLower()
 
         '' Declaramos objetos de Word
